@@ -1,0 +1,217 @@
+Partial Public Class DalroLor
+
+    Public Sub writeOutCurrentRecord(ByVal outFile, ByVal actualWrite)
+
+        Dim frFilesystemObject, frF
+
+        If (actualWrite) Then
+
+            frFilesystemObject = CreateObject("Scripting.FileSystemObject")
+
+            If (frFilesystemObject.FileExists(outFile)) Then
+                ' Mode 8 appends to the file, and True creates it if missing.
+                frF = frFilesystemObject.OpenTextFile(outFile, 8, True)
+            Else
+                frF = frFilesystemObject.CreateTextFile(outFile)
+            End If
+
+            ' A record with no entries formats to "", so an empty line is written.
+            frF.WriteLine(formatOutRecord(newStartTime + "|" + newEndTime + "," + newFeatureCodes + "|" + newAccountCode))
+
+            If (False) Then MsgBox(newStartTime + "|" + newEndTime + "," + newFeatureCodes, , "WRITING TO OUTFILE")
+
+            frF.Close()
+            frFilesystemObject = Nothing
+            frF = Nothing
+        Else
+
+            ' InStr matches any substring, so ",done" is appended at most once.
+            If (InStr(newUsedIDs, "done") <= 0) Then newUsedIDs = newUsedIDs & ",done"
+
+            Me.addElementToHoldArray(Me.getHoldFileString)
+            If (False) Then MsgBox(newStartTime + "|" + newEndTime + "," + newFeatureCodes, , "FLAGGED FOR WRITTING")
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Three or more entries are always kept. Exactly two are kept only when their endings from the
+    ''' last "#" differ, and one entry is rejected.
+    ''' </summary>
+    Public Function validateRecord()
+        Dim result
+
+        Dim conFeatureArray
+        Dim validRecord = False
+
+
+        conFeatureArray = Split(newFeatureCodes, ",")
+
+        If (UBound(conFeatureArray) >= 2) Then
+            validRecord = True
+        ElseIf (UBound(conFeatureArray) = 1) Then
+            If (Mid(conFeatureArray(0), InStrRev(conFeatureArray(0), "#")) = Mid(conFeatureArray(1), InStrRev(conFeatureArray(1), "#"))) = False Then
+                validRecord = True
+            End If
+        End If
+
+        result = validRecord
+        validateRecord = result
+
+    End Function
+
+    Public Function formatOutRecord(ByVal outRecord)
+
+        Dim tmpAccountCode
+
+        Dim tmpOutRecord
+        Dim tmpFeatureCodePart
+        Dim tmpListOfFeatureCodes
+        Dim lastIndex
+        Dim tmpTimeEndOfitem
+        Dim lastFeatureCode
+        Dim currentFeatureCode
+        Dim currentEndTime
+        Dim previousCode
+        Dim currentDeactivationTime
+        Dim currentTime
+        Dim counter
+        Dim uniqueFeatureCodes
+        Dim featureItem
+        Dim itemCode
+        Dim itemTime
+        Dim outStr
+        Dim accountCodeArray
+
+
+        ' The account code is the text after the last "|", and the rest reads
+        ' "start|end,entry,entry...".
+        tmpAccountCode = Right(outRecord, Len(outRecord) - InStrRev(outRecord, "|"))
+        outRecord = Mid(outRecord, 1, InStrRev(outRecord, "|") - 1)
+
+        outStr = ""
+
+
+        tmpListOfFeatureCodes = Split(outRecord, ",")
+        lastIndex = UBound(tmpListOfFeatureCodes)
+        If (lastIndex > 0) Then
+            currentDeactivationTime = InStr(tmpListOfFeatureCodes(1), "#")
+            currentTime = InStrRev(tmpListOfFeatureCodes(1), "#")
+            tmpTimeEndOfitem = Left(tmpListOfFeatureCodes(0), InStr(tmpListOfFeatureCodes(0), "|") - 1)
+            ' Adjacent "#" means the middle code is empty. For example, "t1#A#B" gives feature
+            ' part "A" and seeds outStr with "B#start", while "t1##B" gives "B" and leaves outStr
+            ' empty.
+            If (currentDeactivationTime = currentTime - 1) Then
+                tmpFeatureCodePart = Right(tmpListOfFeatureCodes(1), Len(tmpListOfFeatureCodes(1)) - currentTime)
+            Else
+                tmpFeatureCodePart = Mid(tmpListOfFeatureCodes(1), currentDeactivationTime + 1, currentTime - currentDeactivationTime - 1)
+                outStr = Right(tmpListOfFeatureCodes(1), Len(tmpListOfFeatureCodes(1)) - currentTime) & "#" & tmpTimeEndOfitem
+            End If
+            lastFeatureCode = Right(tmpListOfFeatureCodes(1), Len(tmpListOfFeatureCodes(1)) - currentTime)
+            currentDeactivationTime = InStr(tmpListOfFeatureCodes(lastIndex), "#")
+            currentTime = InStrRev(tmpListOfFeatureCodes(lastIndex), "#")
+            ' Despite its name, currentEndTime holds the text after the last "#" of the final
+            ' entry.
+            currentEndTime = Right(tmpListOfFeatureCodes(lastIndex), Len(tmpListOfFeatureCodes(lastIndex)) - currentTime)
+            For counter = 2 To lastIndex
+                ' Each entry from index 2 on must split into at least three "#" fields.
+                accountCodeArray = Split(tmpListOfFeatureCodes(counter), "#")
+                If (Len(accountCodeArray(1)) > 0 And Len(accountCodeArray(2)) = 0 Or Len(accountCodeArray(2)) > 0 And Len(accountCodeArray(1)) = 0) And (accountCodeArray(0) = tmpTimeEndOfitem) And True Then
+                End If
+
+                ' This runs before the update below, so a middle code is stamped with the time of
+                ' the previously accepted trailing code, or with the start time.
+                If (Len(accountCodeArray(1)) > 0 And accountCodeArray(1) <> lastFeatureCode) And (accountCodeArray(1) <> tmpFeatureCodePart) Then
+                    outStr = outStr & "," & accountCodeArray(1) & "#" & tmpTimeEndOfitem
+                End If
+
+                If (Len(accountCodeArray(2)) > 0 And accountCodeArray(2) <> lastFeatureCode) And (accountCodeArray(2) <> tmpFeatureCodePart) Then
+                    outStr = outStr & "," & accountCodeArray(2) & "#" & accountCodeArray(0)
+                    lastFeatureCode = accountCodeArray(2)
+                    tmpTimeEndOfitem = accountCodeArray(0)
+                End If
+            Next
+
+
+            outStr = stripCommas(outStr)
+
+
+            currentFeatureCode = ""
+            previousCode = ""
+
+            uniqueFeatureCodes = Split(outStr, ",")
+
+            outStr = ""
+
+            For Each featureItem In uniqueFeatureCodes
+                If (Len(featureItem) > 0 And InStr(featureItem, "#") > 1) Then
+                    itemTime = Mid(featureItem, InStr(featureItem, "#") + 1)
+                    itemCode = Left(featureItem, InStr(featureItem, "#") - 1)
+                    ' currentFeatureCode holds the previous item's time here. An item sharing that
+                    ' time is dropped if its code already appears in outStr. A code equal to the
+                    ' last appended code is also dropped.
+                    If (currentFeatureCode = itemTime) And (InStr(Left(outStr, InStr(outStr, itemTime)), itemCode & "#") > 0) Then
+                    Else
+
+                        If (previousCode = itemCode) Then
+                        Else
+                            outStr = outStr & "," & featureItem
+                            previousCode = itemCode
+                        End If
+                    End If
+                    currentFeatureCode = itemTime
+                End If
+            Next
+
+
+
+            outStr = stripCommas(outStr)
+
+            tmpOutRecord = tmpListOfFeatureCodes(0) & "," & tmpFeatureCodePart & "," & currentEndTime & "*" & newAccountCode & "*" & outStr
+
+
+            ' This removes "anonymous" anywhere in the line.
+            tmpOutRecord = Replace(tmpOutRecord, "anonymous", "")
+        Else
+            tmpOutRecord = ""
+        End If
+
+
+        formatOutRecord = tmpOutRecord
+
+    End Function
+
+    Public Sub addElementToHoldArray(ByVal newLine)
+        Dim newLineArray
+
+        newLineArray = Split(newLine, "|")
+
+        If (UBound(newLineArray) > 0) Then
+            ' Field 5 needs at least six "|" fields, and lastTime changes only when that field
+            ' parses as a date.
+            If (IsDate(Me.stripSecondsFraction(newLineArray(5)))) Then
+                Me.lastTime = Me.stripSecondsFraction(newLineArray(5))
+            End If
+        End If
+        ' holdFileArray must already be an array before the first call, and each call grows it by
+        ' one.
+        ReDim Preserve holdFileArray(UBound(holdFileArray) + 1)
+
+        holdFileArray(UBound(holdFileArray)) = newLine
+
+    End Sub
+
+    Public Function stripSecondsFraction(ByVal dateTime)
+        Dim result
+
+
+        ' This cuts at the last "." anywhere, so "10:00:05.123" becomes "10:00:05".
+        If (InStrRev(dateTime, ".") > 0) Then
+            result = Left(dateTime, InStrRev(dateTime, ".") - 1)
+        Else
+            result = dateTime
+        End If
+
+        stripSecondsFraction = result
+    End Function
+End Class
