@@ -4,12 +4,6 @@ Partial Public Class DalroLor
     ''' branches build one from whatever values they currently hold.
     ''' </summary>
     Dim currentLineArray As Object
-    Dim newFeatureCodes As Object
-    Dim newPendingIDs As Object
-    Dim newStartTime As Object
-    Dim newEndTime As Object
-    Dim newUsedIDs As Object
-    Dim newAccountCode As Object
 #Region "BXFERS"
     'BXFER USETIME
     ''' <summary>

@@ -21,6 +21,7 @@ Partial Public Class DalroLor
         intCounter = 0
         ' CreateText replaces any existing hold file, so the whole list is rewritten each time.
         ohold = IO.File.CreateText(holdfile)
+        ohold.NewLine = vbCrLf
         For Each strData In holdFileArray
             ' Entries with fewer than five fields, including the slots blanked by the lookups, are
             ' left out of the file.

@@ -5,12 +5,6 @@ Public Partial Class DalroLor
 
     Private Const debug As Boolean = False
     Private Const quickParse As Boolean = False
-    Private oldFeatureCodes
-    Private oldPendingIDs
-    Private oldStartTime
-    Private oldEndTime
-    Private oldUsedIDs
-    Private oldAccountCode
     Public inputFile
     Public profile
     Public useConnectTime As Object = ""

@@ -43,6 +43,17 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+        Public Property FirstStartDate() As Date
+            Get
+                Return CType(Me("FirstStartDate"),Date)
+            End Get
+            Set
+                Me("FirstStartDate") = value
+            End Set
+        End Property
     End Class
 End Namespace
 
