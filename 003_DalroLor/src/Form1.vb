@@ -8,9 +8,9 @@ Public Class Form1
             My.Settings.FirstStartDate = Today
             My.Settings.Save()
         End If
-        Dim left = 30 - DateDiff(DateInterval.Day, My.Settings.FirstStartDate, Today)
+        Dim daysLeft = 30 - DateDiff(DateInterval.Day, My.Settings.FirstStartDate, Today)
         Using nag As New nagScreen
-            nag.daysLeft = If(left < 0, -1, left)
+            nag.daysLeft = If(daysLeft < 0, -1, daysLeft)
             nag.use64bitUnlock = Environment.Is64BitOperatingSystem
             nag.ShowDialog()
         End Using
