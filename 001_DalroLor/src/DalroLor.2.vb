@@ -21,6 +21,8 @@ Partial Public Class DalroLor
         ' The account code is always read from the last field of the line, whatever the line's
         ' length.
         newAccountCode = getAccountCode(currentLineArray(UBound(currentLineArray))) 'To get the account code
+        ' Fields missing from a short line are read as empty.
+        If UBound(currentLineArray) < 11 Then ReDim Preserve currentLineArray(11)
         ' Takes the text after the first colon; if there is no colon, InStr gives 0 and the whole
         ' field is kept. For example, "5:ABC" gives "ABC", padded to 32 with "0".
         BXticketID = Lpad(Mid(currentLineArray(5), InStr(currentLineArray(5), ":") + 1), "0", 32)
@@ -82,6 +84,8 @@ Partial Public Class DalroLor
         Dim BYTicketID
 
         newAccountCode = getAccountCode(currentLineArray(UBound(currentLineArray)))
+        ' Fields missing from a short line are read as empty.
+        If UBound(currentLineArray) < 10 Then ReDim Preserve currentLineArray(10)
         ' The BY ID is kept unpadded, unlike the 32-wide VSA and BG IDs.
         BYTicketID = Mid(currentLineArray(3), InStr(currentLineArray(3), ":") + 1)
         VSAID = Lpad(Mid(currentLineArray(4), InStr(currentLineArray(4), ":") + 1), "0", 32)
@@ -127,6 +131,8 @@ Partial Public Class DalroLor
         Dim BYTicketID
 
         newAccountCode = getAccountCode(currentLineArray(UBound(currentLineArray)))
+        ' Fields missing from a short line are read as empty.
+        If UBound(currentLineArray) < 10 Then ReDim Preserve currentLineArray(10)
 
         BYTicketID = Mid(currentLineArray(3), InStr(currentLineArray(3), ":") + 1)
         VSAID = Lpad(Mid(currentLineArray(4), InStr(currentLineArray(4), ":") + 1), "0", 32)

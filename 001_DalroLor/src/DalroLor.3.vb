@@ -9,6 +9,8 @@ Partial Public Class DalroLor
 
     Sub processCXFER(pendingTWC)
         newAccountCode = getAccountCode(currentLineArray(UBound(currentLineArray)))
+        ' Fields missing from a short line are read as empty.
+        If UBound(currentLineArray) < 11 Then ReDim Preserve currentLineArray(11)
         ' If a field has no colon, InStr returns 0 and Mid keeps the whole field.
         Dim pendingTo = Lpad(Mid(currentLineArray(5), InStr(currentLineArray(5), ":") + 1), "0", 32)        'Strip everything to the left of : and pad to 32 digits.
         Dim pendingFrom As Object = Mid(currentLineArray(4), InStr(currentLineArray(4), ":") + 1)        'Strip everything to the left of :

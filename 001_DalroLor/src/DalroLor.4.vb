@@ -163,14 +163,13 @@ Partial Public Class DalroLor
         Dim iCounter As Object, recordData As Object, currentRecordArray As Object
         'loop thru the array and look for connection id
         iCounter = UBound(holdFileArray)
-        ' This loop does not stop at the first match. Every entry whose pending field contains the
-        ' ID is cleared, and the fields kept are those of the lowest-index match.
-        Do While iCounter >= 0
+        ' The scan runs from the end of the list and stops at the first entry whose pending field
+        ' holds the ID. That entry is cleared and its fields are kept.
+        Do While iCounter >= 0 And foundit = False
             If Len(holdFileArray(iCounter)) > 0 Then
                 currentRecordArray = Split(holdFileArray(iCounter), "|")
-                ' The match here is by substring, but only an exact ID equal to the argument is
-                ' removed below and sets foundit.
-                If Len(currentRecordArray(2)) > 0 And InStr(currentRecordArray(2), id) Then
+                ' Only a whole ID equal to the argument matches, so "F1" does not take "F12".
+                If Len(currentRecordArray(2)) > 0 And InStr("," & currentRecordArray(2) & ",", "," & id & ",") Then
                     recordData = currentRecordArray
                     holdFileArray(iCounter) = ""
                     newConnectionIDs = recordData(0)

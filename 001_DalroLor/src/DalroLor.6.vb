@@ -41,7 +41,7 @@ Partial Public Class DalroLor
             addedPendingIDs = idsToAdd(oldPendingIDs, newUsedIDs)
 
             If Len(addedPendingIDs) > 0 Then
-                newPendingIDs = newPendingIDs + "," + addedPendingIDs
+                newPendingIDs = stripCommas(newPendingIDs + "," + addedPendingIDs)
             End If
 
             newUsedIDs = mergeAndSort(newUsedIDs, oldUsedIDs)
@@ -276,9 +276,9 @@ Partial Public Class DalroLor
             min = Replace(min, " ", "0")
 
             'get time zone
-            sTime = Mid(sTime, 1, InStrRev(sTime, " ") - 1)
-            ' The last three characters before the final space are taken as the month
-            ' abbreviation.
+            ' RTrim drops the second space before a padded single-digit day.
+            sTime = RTrim(Mid(sTime, 1, InStrRev(sTime, " ") - 1))
+            ' The last three characters before the day are taken as the month abbreviation.
             day = Right(sTime, 3)
 
             'get seconds and milliseconds

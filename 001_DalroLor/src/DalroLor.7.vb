@@ -61,7 +61,8 @@ Sub purgeHoldArray(targetDate, dateThreshold)
           If UBound(Split(selectedElementArray(0),",")) >= 1 AND UBound(Split(selectedElementArray(1),",")) >= 2 AND ageInHours >= (dateThreshold * 24) Then 
             myTempArray = myTempArray + vbcrlf + i
           Else
-              If InStr(selectedElementArray(3),"done") > 0 Then
+              ' Done records are written out here only when old too; a younger one is kept below.
+              If InStr(selectedElementArray(3),"done") > 0 AND ageInHours >= (dateThreshold * 24) Then
                   myTempArray = myTempArray + vbcrlf + i
               End If
           End If

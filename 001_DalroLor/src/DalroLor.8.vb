@@ -6,8 +6,9 @@ Partial Public Class DalroLor
     Public Delegate Sub updateProgressBarEventHandler(ByVal value As Integer)
 
     ''' <summary>
-    ''' Returns "" for records with 120 or fewer fields, records whose field 4 contains "0 0 0 0",
-    ''' and feature IDs other than TWC, CXFER, CFNA, BXFER, CFBY and CFA.
+    ''' Returns "" for records with 119 or fewer fields, records whose field 4 contains "0 0 0 0",
+    ''' records other than TWC with fewer than 124 fields, and feature IDs other than TWC, CXFER,
+    ''' CFNA, BXFER, CFBY and CFA.
     ''' </summary>
     Function radiusToSyslog(ByVal radiusString As String) As Object
 
@@ -57,6 +58,8 @@ Partial Public Class DalroLor
                     temp = "%VOIPAAA-5-VOIP_CALL_HISTORY: CallLegType 1, ConnectionId " & voiceArray(4) & ", SetupTime " & connectTime & ", PeerAddress " & [cType] & ",,,, ConnectTime " & voiceArray(9) & ", DisconnectTime " & voiceArray(10) & ", CallOrigin " & callOrigin & ",,,,,,"
                     temp = temp & vbCrLf & "%VOIPAAA-5-VOIP_FEAT_HISTORY: FEAT_VSA=fn:TWC,ft:" & voiceArray(7) & ",cgn:" & voiceArray(114) & ",cdn:" & voiceArray(115) & ",,fid:" & voiceArray(117) & ",fcid:" & voiceArray(4) & ",,bguid:" & voiceArray(118)
                 Else
+                    ' The other features read fields up to 123.
+                    If UBound(voiceArray) < 123 Then Return ""
                     If featID = "CXFER" Then
                         temp = "%VOIPAAA-5-VOIP_FEAT_HISTORY: FEAT_VSA=fn:CXFER,ft:" & connID & ",,fid:" & voiceArray(115) & ",xconsID:" & voiceArray(117) & ",fcid:" & voiceArray(4) & ",,,,Xor:" & voiceArray(121) & ",Xee:" & voiceArray(122) & ",Xto:" & voiceArray(123) & ",bguid:" & voiceArray(116)
                     Else

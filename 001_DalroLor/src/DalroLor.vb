@@ -176,6 +176,8 @@ Public Partial Class DalroLor
         Dim returnValue As Object
 
         newAccountCode = Me.getAccountCode(currentLineArray(UBound(currentLineArray)))
+        ' Fields missing from a short line are read as empty.
+        If UBound(currentLineArray) < 10 Then ReDim Preserve currentLineArray(10)
 
         inStr_Num = Mid(currentLineArray(3), InStr(currentLineArray(3), ":") + 1)
 

@@ -65,6 +65,11 @@ Public Class ParseTests
         Assert.False(File.Exists("processing.txt"))
         Assert.Equal({1, 2, 3, 4}, progress)
         Assert.True(completed)
+
+        ' A single-digit day may be padded with a second space.
+        NewFolder()
+        Parse(Array.ConvertAll(input, Function(l) l.Replace("Jan 5 2026", "Jan  5 2026")))
+        Assert.Equal({RecordAB}, Lines("records.txt"))
     End Sub
 
     <Fact>
@@ -79,6 +84,11 @@ Public Class ParseTests
         NewFolder()
         Parse(input, "1")
         Assert.Equal({"01/05/2026 10:00:01.000|01/05/2026 10:07:00.000,1001,2002*4411*2002#01/05/2026 10:00:06.000"}, Lines("records.txt"))
+
+        ' A transfer record of 121 fields lacks the fields its line is built from, and gives no line.
+        NewFolder()
+        Parse({String.Join(",", input(0).Split(","c), 0, 121).Replace(",TWC,", ",CXFER,"), input(0), input(1)})
+        Assert.Equal({RecordAB}, Lines("records.txt"))
     End Sub
 
     <Fact>
@@ -116,6 +126,40 @@ Public Class ParseTests
                       X(5) & "," & G(5) & codes & "TWC" & X(5) & ",TWC" & G(5) & "|Y5,TWC" & X(5) & ",TWC" & G(5) & times,
                       Id("P6") & "," & Id("Q6") & "," & X(6) & codes & "F6,TWC" & X(6) & "|F6,TWC" & Id("P6") & ",TWC" & Id("Q6") & ",TWC" & X(6) & times},
                      Lines("site_hld.txt"))
+
+        ' Lines cut short of the fields that their routines read leave those fields empty.
+        NewFolder()
+        Parse({String.Format(feat & "fcid:X{1},,,,fwder:1001", "CFA", 7),
+               String.Format(feat & "xconsID:Y{1},fcid:X{1},,,,Xor:1001", "BXFER", 8),
+               String.Format(feat & "fcid:X{1}", "CFNA", 9),
+               String.Format(feat & "fcid:X{1},,,,fwder:1001", "CFBY", 10),
+               String.Format(feat & "xconsID:Y{1},fcid:X{1}", "CXFER", 11)})
+        Dim day = "|01/05/2026 10:00:00.000#"
+        Assert.Equal({X(7) & "," & day & "1001#|F7,TWC" & X(7) & "|F7,TWC" & X(7) & times,
+                      X(8) & "," & day & "1001#|BX" & X(8) & "-,TWC" & X(8) & "|" & X(8) & ",TWC" & X(8) & times,
+                      X(9) & "," & day & "#||F9,TWC" & X(9) & times,
+                      X(10) & "," & day & "1001#||F10,TWC" & X(10) & times,
+                      X(11) & "," & day & "#|TWC" & X(11) & "|Y11,TWC" & X(11) & times},
+                     Lines("site_hld.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub ArrivingLegTakesItsIdFromItsOwnHeldLegOnly()
+        NewFolder()
+        Dim cfa = "%VOIPAAA-5-VOIP_FEAT_HISTORY: FEAT_VSA=fn:CFA,ft:10:00:00.000" & Day5 & ",,fid:F{0},fcid:X{0},,,,fwder:1001,fwdee:2002,fwdto:3003,frm:1001,bguid:G{0}"
+        Parse({String.Format(cfa, 1), String.Format(cfa, 12), String.Format(cfa, 1)})
+        Dim legs = Function(n) Id("X" & n) & "," & Id("G" & n) & "|01/05/2026 10:00:00.000#1001#3003|"
+        Dim twc = Function(n) "TWC" & Id("X" & n) & ",TWC" & Id("G" & n)
+        Dim times = "|01/05/2026 10:00:00.000|01/05/2026 10:00:00.000|"
+        Assert.Equal({legs(12) & "F12," & twc(12) & "|F12," & twc(12) & times,
+                      legs(1) & twc(1) & "|F1," & twc(1) & times},
+                     Lines("site_hld.txt"))
+
+        ' Another held leg pending the same ID keeps it.
+        NewFolder()
+        File.WriteAllText("site_hld.txt", legs(5) & "F1|F1" & times & vbCrLf & legs(1) & "F1," & twc(1) & "|F1," & twc(1) & times & vbCrLf)
+        Parse({String.Format(cfa, 1)})
+        Assert.Equal({legs(5) & "F1|F1" & times, legs(1) & twc(1) & "|F1," & twc(1) & times}, Lines("site_hld.txt"))
     End Sub
 
     <Fact>
@@ -135,6 +179,13 @@ Public Class ParseTests
         Parse({legC})
         Assert.Equal({"01/03/2026 09:00:00.000|01/03/2026 09:30:00.000,1001,3003*77*2002#01/03/2026 09:00:05.000,3003#01/03/2026 09:01:00.000"}, Lines("records.txt"))
         Assert.Equal({heldC}, Lines("site_hld.txt"))
+
+        ' A done record as young as the last time is kept, and written once at the end.
+        NewFolder()
+        Dim input As New List(Of String) From {legA, twcAB, legB}
+        input.AddRange(New String(1999) {})
+        Parse(input.ToArray())
+        Assert.Equal({RecordAB}, Lines("records.txt"))
     End Sub
 
 End Class
