@@ -24,8 +24,8 @@ namespace ELDENIA.Database
         {
             try
             {
-                var con = new SQLiteConnection(connectionString);
-                var cmd = new SQLiteCommand(String.Format("CREATE TABLE {0} ( {1} )", table, string.Join(",", fields)), con);
+                using var con = new SQLiteConnection(connectionString);
+                using var cmd = new SQLiteCommand(String.Format("CREATE TABLE {0} ( {1} )", table, string.Join(",", fields)), con);
 
                 con.Open();
                 cmd.ExecuteNonQuery();
@@ -52,8 +52,8 @@ namespace ELDENIA.Database
         {
             try
             {
-                var con = new SQLiteConnection(connectionString);
-                var cmd = new SQLiteCommand(String.Format("DROP TABLE IF EXISTS {0}", table), con);
+                using var con = new SQLiteConnection(connectionString);
+                using var cmd = new SQLiteCommand(String.Format("DROP TABLE IF EXISTS {0}", table), con);
 
                 con.Open();
                 cmd.ExecuteNonQuery();
@@ -88,13 +88,13 @@ namespace ELDENIA.Database
                 // Escapes SQL injection characters
                 for (int i = 0; i < values.Length; i++)
                 {
-                    values[i] = values[i].Replace("'", "''");
-                    valuesString += String.Format("'{0}',", values[i]);
+                    string value = values[i].Replace("'", "''");
+                    valuesString += String.Format("'{0}',", value);
                 }
                 valuesString = valuesString.Substring(0, valuesString.Length - 1);
 
-                var con = new SQLiteConnection(connectionString);
-                var cmd = new SQLiteCommand(String.Format("INSERT INTO {0} ( {1} ) VALUES ( {2} )", table, string.Join(",", fields), valuesString), con);
+                using var con = new SQLiteConnection(connectionString);
+                using var cmd = new SQLiteCommand(String.Format("INSERT INTO {0} ( {1} ) VALUES ( {2} )", table, string.Join(",", fields), valuesString), con);
 
                 con.Open();
                 cmd.ExecuteNonQuery();
@@ -148,13 +148,13 @@ namespace ELDENIA.Database
                 // Escapes SQL injection characters
                 for (int i = 0; i < fields.Length; i++)
                 {
-                    values[i] = values[i].Replace("'", "''");
-                    valuesString += fields[i] + "= '" + values[i] + "',";
+                    string value = values[i].Replace("'", "''");
+                    valuesString += fields[i] + "= '" + value + "',";
                 }
                 valuesString = valuesString.Substring(0, valuesString.Length - 1);
 
-                var con = new SQLiteConnection(connectionString);
-                var cmd = new SQLiteCommand(String.Format("UPDATE {0} SET {1} WHERE {2}", table, valuesString, where), con);
+                using var con = new SQLiteConnection(connectionString);
+                using var cmd = new SQLiteCommand(String.Format("UPDATE {0} SET {1} WHERE {2}", table, valuesString, where), con);
 
                 con.Open();
                 cmd.ExecuteNonQuery();
@@ -216,7 +216,12 @@ namespace ELDENIA.Database
             {
                 DataTable rows = Select(table, new string[] { keyField }, string.Format("{0} = '{1}'", keyField, (keyValue ?? "").Replace("'", "''")));
 
-                if (rows != null && rows.Rows.Count > 0)
+                if (rows == null)
+                {
+                    return false;
+                }
+
+                if (rows.Rows.Count > 0)
                 {
                     return Update(table, fields, values, where);
                 }
@@ -271,11 +276,11 @@ namespace ELDENIA.Database
 
             try
             {
-                var con = new SQLiteConnection(connectionString);
-                var cmd = new SQLiteCommand(String.Format("SELECT {1} FROM {0} WHERE {2}", table, string.Join(",", fields), where), con);
+                using var con = new SQLiteConnection(connectionString);
+                using var cmd = new SQLiteCommand(String.Format("SELECT {1} FROM {0} WHERE {2}", table, string.Join(",", fields), where), con);
 
                 con.Open();
-                var reader = cmd.ExecuteReader();
+                using var reader = cmd.ExecuteReader();
                 rows = new DataTable();
                 rows.Load(reader);
 
@@ -288,7 +293,7 @@ namespace ELDENIA.Database
             catch (Exception e)
             {
                 Console.WriteLine(e.Message);
-                return rows;
+                return null;
             }
         }
 
@@ -304,11 +309,11 @@ namespace ELDENIA.Database
 
             try
             {
-                var con = new SQLiteConnection(connectionString);
-                var cmd = new SQLiteCommand(query, con);
+                using var con = new SQLiteConnection(connectionString);
+                using var cmd = new SQLiteCommand(query, con);
 
                 con.Open();
-                var reader = cmd.ExecuteReader();
+                using var reader = cmd.ExecuteReader();
                 rows = new DataTable();
                 rows.Load(reader);
 
@@ -321,7 +326,7 @@ namespace ELDENIA.Database
             catch (Exception e)
             {
                 Console.WriteLine(e.Message);
-                return rows;
+                return null;
             }
         }
 
@@ -337,8 +342,8 @@ namespace ELDENIA.Database
         {
             try
             {
-                var con = new SQLiteConnection(connectionString);
-                var cmd = new SQLiteCommand(String.Format("DELETE FROM {0} WHERE {1}", table, where), con);
+                using var con = new SQLiteConnection(connectionString);
+                using var cmd = new SQLiteCommand(String.Format("DELETE FROM {0} WHERE {1}", table, where), con);
 
                 con.Open();
                 cmd.ExecuteNonQuery();

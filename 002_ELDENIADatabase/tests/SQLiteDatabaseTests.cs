@@ -23,6 +23,13 @@ namespace ELDENIA.Database.Tests
         public void CreateTableAndInsertStoreTheRows()
         {
             Assert.Equal(new[] { "1|O'Neil|Rome", "2|Ada|Oslo" }, Rows(db.Select("people")));
+
+            // The caller's values stay as they were, so the same array can be inserted again.
+            var values = new[] { "3", "D'Arcy", "Rome" };
+            Assert.True(db.Insert("people", Columns, values));
+            values[0] = "4";
+            Assert.True(db.Insert("people", Columns, values));
+            Assert.Equal(new[] { "D'Arcy", "D'Arcy" }, Rows(db.Select("people", new[] { "name" }, "id > 2")));
         }
 
         [Fact]
@@ -42,8 +49,13 @@ namespace ELDENIA.Database.Tests
         [Fact]
         public void UpdateWithWhereChangesOnlyMatchingRows()
         {
-            Assert.True(db.Update("people", new[] { "name", "city" }, new[] { "Ada L", "Bergen" }, "id = 2"));
-            Assert.Equal(new[] { "1|O'Neil|Rome", "2|Ada L|Bergen" }, Rows(db.Select("people")));
+            var values = new[] { "Ada L", "L'Aquila" };
+            Assert.True(db.Update("people", new[] { "name", "city" }, values, "id = 2"));
+            Assert.Equal(new[] { "1|O'Neil|Rome", "2|Ada L|L'Aquila" }, Rows(db.Select("people")));
+
+            // The same values again give the same text.
+            Assert.True(db.Update("people", new[] { "name", "city" }, values, "id = 1"));
+            Assert.Equal(new[] { "1|Ada L|L'Aquila", "2|Ada L|L'Aquila" }, Rows(db.Select("people")));
         }
 
         [Fact]
