@@ -2,7 +2,7 @@ using System;
 using System.Data;
 using ELDENIA.Database;
 
-// Usage: dotnet run --project 002_ELDENIADatabase/example -- PATH.db
+// Usage: dotnet run --project ELDENIA.Database/example -- PATH.db
 if (args.Length != 1)
 {
     Console.Error.WriteLine("usage: ELDENIADatabase.Example DATABASE_FILE");
