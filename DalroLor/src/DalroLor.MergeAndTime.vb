@@ -236,15 +236,15 @@ Partial Public Class DalroLor
 #Region "Time format functions"
 
     Function toStandardTime(ByVal sTime)
-        Dim hr, min, ampm, sec, milsec, newTime, mon, day, year
+        Dim hr, min, sec, milsec, newTime, mon, day, monthName, year
 
         newTime = ""
         hr = ""
         min = ""
-        ampm = ""
         sec = ""
         milsec = ""
         day = ""
+        monthName = ""
         mon = ""
         year = ""
 
@@ -252,16 +252,16 @@ Partial Public Class DalroLor
         ' A leading "." or "*" marker is stripped, unless it is the only character.
         If (Left(sTime, 1) = "." Or Left(sTime, 1) = "*") And Len(sTime) > 1 Then sTime = (Mid(sTime, 2)) 'remove signs
 
-        If InStr(sTime, "/") = 3 Then 'SELDAREL Time format: DD/MMM/YYYY HH:MM:SS.SSS
-            ' Characters 1-2 become the first output field through the month lookup, 4-5 the
-            ' second, 7-10 the year, 12-13 the hour, 15-16 the minutes, 18-19 the seconds and
-            ' 21-23 the milliseconds.
-            day = Lpad(Mid(sTime, 1, 2), "0", 2)
-            min = Lpad(Mid(sTime, 4, 2), "0", 2)
+        If InStr(sTime, "/") = 3 Then 'SELDAREL Time format: MM/DD/YYYY HH:MM:SS.SSS
+            ' Characters 1-2 are the month, which goes through the month lookup, 4-5 the day,
+            ' 7-10 the year, 12-13 the hour, 15-16 the minutes, 18-19 the seconds and 21-23 the
+            ' milliseconds.
+            monthName = Lpad(Mid(sTime, 1, 2), "0", 2)
+            day = Lpad(Mid(sTime, 4, 2), "0", 2)
             year = Mid(sTime, 7, 4)
             hr = Lpad(Mid(sTime, 12, 2), "0", 2)
-            sec = Lpad(Mid(sTime, 15, 2), "0", 2)
-            ampm = Lpad(Mid(sTime, 18, 2), "0", 2)
+            min = Lpad(Mid(sTime, 15, 2), "0", 2)
+            sec = Lpad(Mid(sTime, 18, 2), "0", 2)
             milsec = Lpad(Mid(sTime, 21, 3), "0", 3)
         ElseIf InStr(sTime, ":") = 3 Then 'Need to parse the format of output "DDD MMM  1 11:54:27.592 EDT 2012 CDT" DEFAULT OUTPUT FORMAT
 
@@ -270,28 +270,28 @@ Partial Public Class DalroLor
             ' Drops the space and the four-digit year.
             sTime = Mid(sTime, 1, Len(sTime) - 5)
 
-            'get minutes, if it is included
-            min = Lpad(Right(sTime, 2), "0", 2) 'includes minutes
+            'get day
+            day = Lpad(Right(sTime, 2), "0", 2)
             ' A single-digit day read as " 1" becomes "01".
-            min = Replace(min, " ", "0")
+            day = Replace(day, " ", "0")
 
-            'get time zone
+            'get month
             ' RTrim drops the second space before a padded single-digit day.
             sTime = RTrim(Mid(sTime, 1, InStrRev(sTime, " ") - 1))
             ' The last three characters before the day are taken as the month abbreviation.
-            day = Right(sTime, 3)
+            monthName = Right(sTime, 3)
 
-            'get seconds and milliseconds
+            'get hours, minutes, seconds and milliseconds
             hr = Lpad(Mid(sTime, 1, 2), "0", 2)
-            sec = Lpad(Mid(sTime, 4, 2), "0", 2)
-            ampm = Lpad(Mid(sTime, 7, 2), "0", 2)
+            min = Lpad(Mid(sTime, 4, 2), "0", 2)
+            sec = Lpad(Mid(sTime, 7, 2), "0", 2)
             milsec = Lpad(Mid(sTime, 10, 3), "0", 3)
 
         End If
 
 
         'convert month into number
-        Select Case day
+        Select Case monthName
             Case "Jan"
                 mon = "01"
             Case "Feb"
@@ -319,12 +319,12 @@ Partial Public Class DalroLor
             Case Else
                 ' Text that matches no month name, such as a numeric month, passes through
                 ' unchanged.
-                mon = day
+                mon = monthName
         End Select
 
         ' Gives "MM/DD/YYYY HH:MM:SS.mmm" when every field is filled. Input that matches neither
         ' branch yields "// ::.".
-        newTime = mon & "/" & min & "/" & year & " " & hr & ":" & sec & ":" & ampm & "." & milsec
+        newTime = mon & "/" & day & "/" & year & " " & hr & ":" & min & ":" & sec & "." & milsec
 
         Return newTime
     End Function

@@ -70,18 +70,18 @@ Partial Public Class DalroLor
         Dim lastIndex
         Dim tmpTimeEndOfitem
         Dim lastFeatureCode
-        Dim currentFeatureCode
-        Dim currentEndTime
+        Dim previousTime
+        Dim lastEntryCode
         Dim previousCode
-        Dim currentDeactivationTime
-        Dim currentTime
+        Dim firstHash
+        Dim lastHash
         Dim counter
         Dim uniqueFeatureCodes
         Dim featureItem
         Dim itemCode
         Dim itemTime
         Dim outStr
-        Dim accountCodeArray
+        Dim entryFields
 
 
         ' The account code is the text after the last "|", and the rest reads
@@ -95,40 +95,39 @@ Partial Public Class DalroLor
         tmpListOfFeatureCodes = Split(outRecord, ",")
         lastIndex = UBound(tmpListOfFeatureCodes)
         If (lastIndex > 0) Then
-            currentDeactivationTime = InStr(tmpListOfFeatureCodes(1), "#")
-            currentTime = InStrRev(tmpListOfFeatureCodes(1), "#")
+            firstHash = InStr(tmpListOfFeatureCodes(1), "#")
+            lastHash = InStrRev(tmpListOfFeatureCodes(1), "#")
             tmpTimeEndOfitem = Left(tmpListOfFeatureCodes(0), InStr(tmpListOfFeatureCodes(0), "|") - 1)
             ' Adjacent "#" means the middle code is empty. For example, "t1#A#B" gives feature
             ' part "A" and seeds outStr with "B#start", while "t1##B" gives "B" and leaves outStr
             ' empty.
-            If (currentDeactivationTime = currentTime - 1) Then
-                tmpFeatureCodePart = Right(tmpListOfFeatureCodes(1), Len(tmpListOfFeatureCodes(1)) - currentTime)
+            If (firstHash = lastHash - 1) Then
+                tmpFeatureCodePart = Right(tmpListOfFeatureCodes(1), Len(tmpListOfFeatureCodes(1)) - lastHash)
             Else
-                tmpFeatureCodePart = Mid(tmpListOfFeatureCodes(1), currentDeactivationTime + 1, currentTime - currentDeactivationTime - 1)
-                outStr = Right(tmpListOfFeatureCodes(1), Len(tmpListOfFeatureCodes(1)) - currentTime) & "#" & tmpTimeEndOfitem
+                tmpFeatureCodePart = Mid(tmpListOfFeatureCodes(1), firstHash + 1, lastHash - firstHash - 1)
+                outStr = Right(tmpListOfFeatureCodes(1), Len(tmpListOfFeatureCodes(1)) - lastHash) & "#" & tmpTimeEndOfitem
             End If
-            lastFeatureCode = Right(tmpListOfFeatureCodes(1), Len(tmpListOfFeatureCodes(1)) - currentTime)
-            currentDeactivationTime = InStr(tmpListOfFeatureCodes(lastIndex), "#")
-            currentTime = InStrRev(tmpListOfFeatureCodes(lastIndex), "#")
-            ' Despite its name, currentEndTime holds the text after the last "#" of the final
-            ' entry.
-            currentEndTime = Right(tmpListOfFeatureCodes(lastIndex), Len(tmpListOfFeatureCodes(lastIndex)) - currentTime)
+            lastFeatureCode = Right(tmpListOfFeatureCodes(1), Len(tmpListOfFeatureCodes(1)) - lastHash)
+            firstHash = InStr(tmpListOfFeatureCodes(lastIndex), "#")
+            lastHash = InStrRev(tmpListOfFeatureCodes(lastIndex), "#")
+            ' lastEntryCode is the text after the last "#" of the final entry.
+            lastEntryCode = Right(tmpListOfFeatureCodes(lastIndex), Len(tmpListOfFeatureCodes(lastIndex)) - lastHash)
             For counter = 2 To lastIndex
                 ' Each entry from index 2 on must split into at least three "#" fields.
-                accountCodeArray = Split(tmpListOfFeatureCodes(counter), "#")
-                If (Len(accountCodeArray(1)) > 0 And Len(accountCodeArray(2)) = 0 Or Len(accountCodeArray(2)) > 0 And Len(accountCodeArray(1)) = 0) And (accountCodeArray(0) = tmpTimeEndOfitem) And True Then
+                entryFields = Split(tmpListOfFeatureCodes(counter), "#")
+                If (Len(entryFields(1)) > 0 And Len(entryFields(2)) = 0 Or Len(entryFields(2)) > 0 And Len(entryFields(1)) = 0) And (entryFields(0) = tmpTimeEndOfitem) And True Then
                 End If
 
                 ' This runs before the update below, so a middle code is stamped with the time of
                 ' the previously accepted trailing code, or with the start time.
-                If (Len(accountCodeArray(1)) > 0 And accountCodeArray(1) <> lastFeatureCode) And (accountCodeArray(1) <> tmpFeatureCodePart) Then
-                    outStr = outStr & "," & accountCodeArray(1) & "#" & tmpTimeEndOfitem
+                If (Len(entryFields(1)) > 0 And entryFields(1) <> lastFeatureCode) And (entryFields(1) <> tmpFeatureCodePart) Then
+                    outStr = outStr & "," & entryFields(1) & "#" & tmpTimeEndOfitem
                 End If
 
-                If (Len(accountCodeArray(2)) > 0 And accountCodeArray(2) <> lastFeatureCode) And (accountCodeArray(2) <> tmpFeatureCodePart) Then
-                    outStr = outStr & "," & accountCodeArray(2) & "#" & accountCodeArray(0)
-                    lastFeatureCode = accountCodeArray(2)
-                    tmpTimeEndOfitem = accountCodeArray(0)
+                If (Len(entryFields(2)) > 0 And entryFields(2) <> lastFeatureCode) And (entryFields(2) <> tmpFeatureCodePart) Then
+                    outStr = outStr & "," & entryFields(2) & "#" & entryFields(0)
+                    lastFeatureCode = entryFields(2)
+                    tmpTimeEndOfitem = entryFields(0)
                 End If
             Next
 
@@ -136,7 +135,7 @@ Partial Public Class DalroLor
             outStr = stripCommas(outStr)
 
 
-            currentFeatureCode = ""
+            previousTime = ""
             previousCode = ""
 
             uniqueFeatureCodes = Split(outStr, ",")
@@ -147,10 +146,9 @@ Partial Public Class DalroLor
                 If (Len(featureItem) > 0 And InStr(featureItem, "#") > 1) Then
                     itemTime = Mid(featureItem, InStr(featureItem, "#") + 1)
                     itemCode = Left(featureItem, InStr(featureItem, "#") - 1)
-                    ' currentFeatureCode holds the previous item's time here. An item sharing that
-                    ' time is dropped if its code already appears in outStr. A code equal to the
-                    ' last appended code is also dropped.
-                    If (currentFeatureCode = itemTime) And (InStr(Left(outStr, InStr(outStr, itemTime)), itemCode & "#") > 0) Then
+                    ' An item sharing the previous item's time is dropped if its code already
+                    ' appears in outStr. A code equal to the last appended code is also dropped.
+                    If (previousTime = itemTime) And (InStr(Left(outStr, InStr(outStr, itemTime)), itemCode & "#") > 0) Then
                     Else
 
                         If (previousCode = itemCode) Then
@@ -159,7 +157,7 @@ Partial Public Class DalroLor
                             previousCode = itemCode
                         End If
                     End If
-                    currentFeatureCode = itemTime
+                    previousTime = itemTime
                 End If
             Next
 
@@ -167,7 +165,7 @@ Partial Public Class DalroLor
 
             outStr = stripCommas(outStr)
 
-            tmpOutRecord = tmpListOfFeatureCodes(0) & "," & tmpFeatureCodePart & "," & currentEndTime & "*" & newAccountCode & "*" & outStr
+            tmpOutRecord = tmpListOfFeatureCodes(0) & "," & tmpFeatureCodePart & "," & lastEntryCode & "*" & newAccountCode & "*" & outStr
 
 
             ' This removes "anonymous" anywhere in the line.

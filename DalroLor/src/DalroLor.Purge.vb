@@ -2,14 +2,14 @@ Imports System.IO
 
 Partial Public Class DalroLor
 
-   Public Function Lpad(arg, padchr, lambai)
-      Dim rashiKloh = 1
-      ' If the trimmed length already reaches lambai, the loop never runs and arg comes back
+   Public Function Lpad(arg, padchr, length)
+      Dim count = 1
+      ' If the trimmed arg already has length characters, the loop never runs and arg comes back
       ' untrimmed.
-      Dim padUntil = lambai - Len(Trim(arg))
-      While (rashiKloh <= padUntil)
+      Dim padUntil = length - Len(Trim(arg))
+      While (count <= padUntil)
         arg = padchr & Trim(arg)
-        rashiKloh = rashiKloh + 1
+        count = count + 1
       End While
       Return arg
    End Function

@@ -24,7 +24,7 @@ Partial Public Class DalroLor
                 Dim connID
                 Dim callOrigin
                 Dim connectTime
-                Dim [cType]
+                Dim peerAddress
                 ' Field 113 is used as the feature connection ID only when it has at least 20
                 ' characters; otherwise field 7 is used.
                 If Len(voiceArray(113)) >= 20 Then
@@ -40,14 +40,14 @@ Partial Public Class DalroLor
                     If Len(voiceArray(8)) > 5 Or voiceArray(13) = "originate" Then
                         callOrigin = 1
                     End If
-                    [cType] = voiceArray(5)
+                    peerAddress = voiceArray(5)
                     ' If field 5 is empty or only quote marks, the peer address comes from field
                     ' 21 or 22, depending on origin.
-                    If Len(Replace([cType], Chr(34), "")) = 0 Then
+                    If Len(Replace(peerAddress, Chr(34), "")) = 0 Then
                         If callOrigin = 2 Then
-                            [cType] = voiceArray(21)
+                            peerAddress = voiceArray(21)
                         Else
-                            [cType] = voiceArray(22)
+                            peerAddress = voiceArray(22)
                         End If
                     End If
                     connectTime = voiceArray(7)
@@ -55,7 +55,7 @@ Partial Public Class DalroLor
                     If useConnectTime = "1" Then
                         connectTime = voiceArray(9)
                     End If
-                    temp = "%VOIPAAA-5-VOIP_CALL_HISTORY: CallLegType 1, ConnectionId " & voiceArray(4) & ", SetupTime " & connectTime & ", PeerAddress " & [cType] & ",,,, ConnectTime " & voiceArray(9) & ", DisconnectTime " & voiceArray(10) & ", CallOrigin " & callOrigin & ",,,,,,"
+                    temp = "%VOIPAAA-5-VOIP_CALL_HISTORY: CallLegType 1, ConnectionId " & voiceArray(4) & ", SetupTime " & connectTime & ", PeerAddress " & peerAddress & ",,,, ConnectTime " & voiceArray(9) & ", DisconnectTime " & voiceArray(10) & ", CallOrigin " & callOrigin & ",,,,,,"
                     temp = temp & vbCrLf & "%VOIPAAA-5-VOIP_FEAT_HISTORY: FEAT_VSA=fn:TWC,ft:" & voiceArray(7) & ",cgn:" & voiceArray(114) & ",cdn:" & voiceArray(115) & ",,fid:" & voiceArray(117) & ",fcid:" & voiceArray(4) & ",,bguid:" & voiceArray(118)
                 Else
                     ' The other features read fields up to 123.

@@ -171,19 +171,19 @@ Public Partial Class DalroLor
     End Sub
 
     Sub processCFA(ByVal pendingTWC As Object)
-        Dim inStr_Num As Object
-        Dim standardTime As Object
+        Dim vsaID As Object
+        Dim connectionID As Object
         Dim returnValue As Object
 
         newAccountCode = Me.getAccountCode(currentLineArray(UBound(currentLineArray)))
         ' Fields missing from a short line are read as empty.
         If UBound(currentLineArray) < 10 Then ReDim Preserve currentLineArray(10)
 
-        inStr_Num = Mid(currentLineArray(3), InStr(currentLineArray(3), ":") + 1)
+        vsaID = Mid(currentLineArray(3), InStr(currentLineArray(3), ":") + 1)
 
         ' Field 4 and field 12 are padded the same way, so either one can match a held connection
         ' ID.
-        standardTime = Me.Lpad(Mid(currentLineArray(4), InStr(currentLineArray(4), ":") + 1), "0", 32)
+        connectionID = Me.Lpad(Mid(currentLineArray(4), InStr(currentLineArray(4), ":") + 1), "0", 32)
 
         Dim blackCallID As Object = Me.getBGUIDfromTWC(pendingTWC)
 
@@ -195,33 +195,33 @@ Public Partial Class DalroLor
         End If
 
         'check to see if vsa is found
-        If Me.isVSAFound(inStr_Num) = False Then
+        If Me.isVSAFound(vsaID) = False Then
             newStartTime = toStandardTime(Mid(currentLineArray(1), InStr(currentLineArray(1), ":") + 1))
             newEndTime = toStandardTime(Mid(currentLineArray(1), InStr(currentLineArray(1), ":") + 1))
-            newConnectionIDs = removeDupsInString(standardTime & "," & blackCallID)
+            newConnectionIDs = removeDupsInString(connectionID & "," & blackCallID)
 
             ' Format is startTime#field8value#field10value.
             newFeatureCodes = newStartTime + "#" + Mid(currentLineArray(8), InStr(currentLineArray(8), ":") + 1) + "#" + Mid(currentLineArray(10), InStr(currentLineArray(10), ":") + 1)
-            newPendingIDs = inStr_Num + "," + getTWCID(newConnectionIDs)
+            newPendingIDs = vsaID + "," + getTWCID(newConnectionIDs)
             newUsedIDs = Mid(currentLineArray(3), InStr(currentLineArray(3), ":") + 1) + "," + getTWCID(newConnectionIDs)
             lookUpAndMerge(blackCallID)
 
             addElementToHoldArray(getHoldFileString())
 
         Else 'else if vsa is found
-            If lookUpID(standardTime) Then
+            If lookUpID(connectionID) Then
                 'another leg has arrived at the twc.  add the other leg
                 lookUpAndMerge(blackCallID)
                 addElementToHoldArray(getHoldFileString())
                 ' remove from hold array
-                returnValue = lookUpAndRemoveVSAID(inStr_Num)
+                returnValue = lookUpAndRemoveVSAID(vsaID)
             Else 'try lookup on black id
                 If lookUpID(blackCallID) Then
                     ' found black leg
-                    lookUpAndMerge(standardTime)
+                    lookUpAndMerge(connectionID)
                     addElementToHoldArray(getHoldFileString())
                     ' remove from hold array
-                    returnValue = lookUpAndRemoveVSAID(inStr_Num)
+                    returnValue = lookUpAndRemoveVSAID(vsaID)
                 Else  'if black id not found
                     'neither connectid nor vsaid was found
                     addElementToHoldArray(getHoldFileString())
