@@ -17,8 +17,7 @@ Partial Public Class DalroLor
     '=========================================================
     Public Sub writeHoldFile(ByVal holdfile As Object)
         Dim strData As Object
-        Dim intCounter, ohold As Object
-        intCounter = 0
+        Dim ohold As Object
         ' CreateText replaces any existing hold file, so the whole list is rewritten each time.
         ohold = IO.File.CreateText(holdfile)
         ohold.NewLine = vbCrLf
@@ -26,9 +25,8 @@ Partial Public Class DalroLor
             ' Entries with fewer than five fields, including the slots blanked by the lookups, are
             ' left out of the file.
             If Len(strData) > 0 And (UBound(Split(strData, "|")) >= 4) Then
-                ohold.WriteLine(Trim(holdFileArray(intCounter)))
+                ohold.WriteLine(Trim(strData))
             End If
-            intCounter = intCounter + 1
         Next
         ohold.Close()
         ohold = Nothing
@@ -57,7 +55,7 @@ Partial Public Class DalroLor
 
     Public Function lookUpID(ByVal id As Object) As Object
         Dim foundit As Object = False
-        Dim iCounter As Object, recordData As Object, currentRecordArray As Object
+        Dim iCounter As Object, currentRecordArray As Object
         'loop thru the array and look for connection id
         iCounter = UBound(holdFileArray)
         Do While iCounter >= 0 And foundit = False
@@ -66,20 +64,19 @@ Partial Public Class DalroLor
                 ' This is a substring match on field 1. An empty ID never matches. The scan runs
                 ' from the end of the list and stops at the first hit.
                 If InStr(currentRecordArray(0), id) And Len(id) > 0 Then
-                    recordData = currentRecordArray
                     ' The matched entry is blanked rather than removed. writeHoldFile skips blank
                     ' entries.
                     holdFileArray(iCounter) = ""
-                    newConnectionIDs = recordData(0)
-                    newFeatureCodes = recordData(1)
-                    newPendingIDs = recordData(2)
-                    newUsedIDs = recordData(3)
-                    newStartTime = recordData(4)
-                    newEndTime = recordData(5)
+                    newConnectionIDs = currentRecordArray(0)
+                    newFeatureCodes = currentRecordArray(1)
+                    newPendingIDs = currentRecordArray(2)
+                    newUsedIDs = currentRecordArray(3)
+                    newStartTime = currentRecordArray(4)
+                    newEndTime = currentRecordArray(5)
                     ' Only field 7 is optional here. Entries with fewer than six fields fail on
                     ' the reads above.
-                    If UBound(recordData) >= 6 Then
-                        newAccountCode = recordData(6)
+                    If UBound(currentRecordArray) >= 6 Then
+                        newAccountCode = currentRecordArray(6)
                     End If
                     foundit = True
                     lookUpID = True '' Map is found becuse it exists in the array already
@@ -129,7 +126,7 @@ Partial Public Class DalroLor
                     ' The scan goes on through the whole list, so the last "BX" ID containing the
                     ' argument wins. The result stays "" when nothing matches.
                     For Each foundID In currentIDArray
-                        If InStr(foundID, id) > 0 And Left(foundID, CInt("2")) = "BX" Then
+                        If InStr(foundID, id) > 0 And Left(foundID, 2) = "BX" Then
                             isBXVSAFound = foundID
                             foundit = True
                         End If
@@ -160,7 +157,7 @@ Partial Public Class DalroLor
     '' ****** THIS LOOKS UP CONNECT ID IN THE PENDING ARRAY LIST ******
     Public Function lookUpAndRemoveVSAID(ByVal id As Object) As Object 'BX, VSA ids only
         Dim foundit As Object = False
-        Dim iCounter As Object, recordData As Object, currentRecordArray As Object
+        Dim iCounter As Object, currentRecordArray As Object
         'loop thru the array and look for connection id
         iCounter = UBound(holdFileArray)
         ' The scan runs from the end of the list and stops at the first entry whose pending field
@@ -170,15 +167,14 @@ Partial Public Class DalroLor
                 currentRecordArray = Split(holdFileArray(iCounter), "|")
                 ' Only a whole ID equal to the argument matches, so "F1" does not take "F12".
                 If Len(currentRecordArray(2)) > 0 And InStr("," & currentRecordArray(2) & ",", "," & id & ",") Then
-                    recordData = currentRecordArray
                     holdFileArray(iCounter) = ""
-                    newConnectionIDs = recordData(0)
-                    newFeatureCodes = recordData(1)
+                    newConnectionIDs = currentRecordArray(0)
+                    newFeatureCodes = currentRecordArray(1)
                     Dim idID As Object
                     newPendingIDs = ""
                     ' Example: pending "BX1,VSA2" with id "VSA2" gives ",BX1", and the leading
                     ' comma is trimmed to "BX1".
-                    For Each idID In Split(removeDupsInString(recordData(2)), ",")
+                    For Each idID In Split(removeDupsInString(currentRecordArray(2)), ",")
                         If id = idID Then
                             foundit = True
                         Else
@@ -188,12 +184,12 @@ Partial Public Class DalroLor
                     If InStr(newPendingIDs, ",") = 1 Then
                         newPendingIDs = Mid(newPendingIDs, 2, Len(newPendingIDs))
                     End If
-                    newUsedIDs = recordData(3)
-                    newStartTime = recordData(4)
-                    newEndTime = recordData(5)
+                    newUsedIDs = currentRecordArray(3)
+                    newStartTime = currentRecordArray(4)
+                    newEndTime = currentRecordArray(5)
                     ' Field 7 is read without a bounds check, so matched entries must hold all
                     ' seven fields.
-                    newAccountCode = recordData(6)
+                    newAccountCode = currentRecordArray(6)
                 End If
             End If
             iCounter = iCounter - 1

@@ -153,7 +153,7 @@ Partial Public Class DalroLor
     '=============================================
 
     Function mergeAndSort(ByVal csvString1, ByVal csvString2)
-        Dim i_max, j_max, stringArray, i, j, k, newString
+        Dim stringArray, i, j, k, newString
         Dim newString2
         k = 0
 
@@ -250,7 +250,7 @@ Partial Public Class DalroLor
 
 
         ' A leading "." or "*" marker is stripped, unless it is the only character.
-        If (Left(sTime, 1) = "." Or Left(sTime, 1) = "*") And Len(sTime) > 1 Then sTime = (Mid(sTime, 2)) 'remove signs
+        If (Left(sTime, 1) = "." Or Left(sTime, 1) = "*") And Len(sTime) > 1 Then sTime = Mid(sTime, 2) 'remove signs
 
         If InStr(sTime, "/") = 3 Then 'SELDAREL Time format: MM/DD/YYYY HH:MM:SS.SSS
             ' Characters 1-2 are the month, which goes through the month lookup, 4-5 the day,

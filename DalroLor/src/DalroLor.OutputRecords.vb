@@ -18,7 +18,7 @@ Partial Public Class DalroLor
             ' A record with no entries formats to "", so an empty line is written.
             frF.WriteLine(formatOutRecord(newStartTime + "|" + newEndTime + "," + newFeatureCodes + "|" + newAccountCode))
 
-            If (False) Then MsgBox(newStartTime + "|" + newEndTime + "," + newFeatureCodes, , "WRITING TO OUTFILE")
+            If debug Then MsgBox(newStartTime + "|" + newEndTime + "," + newFeatureCodes, , "WRITING TO OUTFILE")
 
             frF.Close()
             frFilesystemObject = Nothing
@@ -29,7 +29,7 @@ Partial Public Class DalroLor
             If (InStr(newUsedIDs, "done") <= 0) Then newUsedIDs = newUsedIDs & ",done"
 
             Me.addElementToHoldArray(Me.getHoldFileString)
-            If (False) Then MsgBox(newStartTime + "|" + newEndTime + "," + newFeatureCodes, , "FLAGGED FOR WRITTING")
+            If debug Then MsgBox(newStartTime + "|" + newEndTime + "," + newFeatureCodes, , "FLAGGED FOR WRITTING")
         End If
 
     End Sub
@@ -39,8 +39,6 @@ Partial Public Class DalroLor
     ''' last "#" differ, and one entry is rejected.
     ''' </summary>
     Public Function validateRecord()
-        Dim result
-
         Dim conFeatureArray
         Dim validRecord = False
 
@@ -55,14 +53,11 @@ Partial Public Class DalroLor
             End If
         End If
 
-        result = validRecord
-        validateRecord = result
+        validateRecord = validRecord
 
     End Function
 
     Public Function formatOutRecord(ByVal outRecord)
-
-        Dim tmpAccountCode
 
         Dim tmpOutRecord
         Dim tmpFeatureCodePart
@@ -84,9 +79,8 @@ Partial Public Class DalroLor
         Dim entryFields
 
 
-        ' The account code is the text after the last "|", and the rest reads
+        ' The account code after the last "|" is cut off, and the rest reads
         ' "start|end,entry,entry...".
-        tmpAccountCode = Right(outRecord, Len(outRecord) - InStrRev(outRecord, "|"))
         outRecord = Mid(outRecord, 1, InStrRev(outRecord, "|") - 1)
 
         outStr = ""
@@ -115,8 +109,6 @@ Partial Public Class DalroLor
             For counter = 2 To lastIndex
                 ' Each entry from index 2 on must split into at least three "#" fields.
                 entryFields = Split(tmpListOfFeatureCodes(counter), "#")
-                If (Len(entryFields(1)) > 0 And Len(entryFields(2)) = 0 Or Len(entryFields(2)) > 0 And Len(entryFields(1)) = 0) And (entryFields(0) = tmpTimeEndOfitem) And True Then
-                End If
 
                 ' This runs before the update below, so a middle code is stamped with the time of
                 ' the previously accepted trailing code, or with the start time.

@@ -1,10 +1,5 @@
 Partial Public Class DalroLor
 
-#Region "--- Global Variables -------------------------------------------"
-
-
-#End Region
-
 #Region "Parsing Subroutines"
 
     Sub processCXFER(pendingTWC)
@@ -41,7 +36,6 @@ Partial Public Class DalroLor
             Call addElementToHoldArray(getHoldFileString())
 
         End If
-        Return
 
     End Sub
 
@@ -140,7 +134,6 @@ Partial Public Class DalroLor
         Else
             Call addElementToHoldArray(getHoldFileString())
         End If
-        timeincrement = 0
 
     End Sub
 

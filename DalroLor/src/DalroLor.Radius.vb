@@ -20,7 +20,7 @@ Partial Public Class DalroLor
         '   Shift indicies up 1 due to leading comma
 
         If UBound(voiceArray) > 118 Then
-            If UBound(voiceArray) > 118 And InStr(voiceArray(4), "0 0 0 0") = 0 Then
+            If InStr(voiceArray(4), "0 0 0 0") = 0 Then
                 Dim connID
                 Dim callOrigin
                 Dim connectTime

@@ -11,10 +11,8 @@ Partial Public Class DalroLor
     ''' </summary>
     ''' <param name="pendingTWC">and array entry from the PendingTWCArray</param>
     Sub processBXFER(pendingTWC)
-        Dim vsaID
         Dim BXticketID
         Dim BGticketID
-        Dim VSAFound
         Dim newPeer As Object
         newPeer = ""
 
@@ -26,7 +24,6 @@ Partial Public Class DalroLor
         ' Takes the text after the first colon; if there is no colon, InStr gives 0 and the whole
         ' field is kept. For example, "5:ABC" gives "ABC", padded to 32 with "0".
         BXticketID = Lpad(Mid(currentLineArray(5), InStr(currentLineArray(5), ":") + 1), "0", 32)
-        VSAID = Lpad(Mid(currentLineArray(5), InStr(currentLineArray(5), ":") + 1), "0", 32)
 
         'not all BXFERS that fail have the far side BG
         BGticketID = getBGUIDfromTWC(pendingTWC)
@@ -35,7 +32,6 @@ Partial Public Class DalroLor
         If UBound(currentLineArray) >= 12 And BGticketID = "" Then
             BGticketID = Lpad(Mid(currentLineArray(12), InStr(currentLineArray(12), ":") + 1), "0", 32)
         End If
-        VSAFound = False
 
         newPeer = isBXVSAFound(BXticketID)
         ' If the BX ticket finds no peer, the BG ticket is tried next.
@@ -67,7 +63,7 @@ Partial Public Class DalroLor
             lookUpAndMerge(BXticketID)
             lookUpAndMerge(BGticketID)
             addElementToHoldArray(getHoldFileString)
-            VSAFound = lookUpAndRemoveVSAID(newPeer)
+            lookUpAndRemoveVSAID(newPeer)
         End If
     End Sub
 #End Region

@@ -173,7 +173,6 @@ Public Partial Class DalroLor
     Sub processCFA(ByVal pendingTWC As Object)
         Dim vsaID As Object
         Dim connectionID As Object
-        Dim returnValue As Object
 
         newAccountCode = Me.getAccountCode(currentLineArray(UBound(currentLineArray)))
         ' Fields missing from a short line are read as empty.
@@ -214,14 +213,14 @@ Public Partial Class DalroLor
                 lookUpAndMerge(blackCallID)
                 addElementToHoldArray(getHoldFileString())
                 ' remove from hold array
-                returnValue = lookUpAndRemoveVSAID(vsaID)
+                lookUpAndRemoveVSAID(vsaID)
             Else 'try lookup on black id
                 If lookUpID(blackCallID) Then
                     ' found black leg
                     lookUpAndMerge(connectionID)
                     addElementToHoldArray(getHoldFileString())
                     ' remove from hold array
-                    returnValue = lookUpAndRemoveVSAID(vsaID)
+                    lookUpAndRemoveVSAID(vsaID)
                 Else  'if black id not found
                     'neither connectid nor vsaid was found
                     addElementToHoldArray(getHoldFileString())
