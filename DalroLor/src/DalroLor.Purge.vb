@@ -38,7 +38,7 @@ Partial Public Class DalroLor
 Sub purgeHoldArray(targetDate, dateThreshold)
     Dim holdSnapshot
     holdSnapshot  = holdFileArray
-    Dim myTempArray = ""
+    Dim writeOutList = ""
     Dim inTargetDate = False
     Dim ageInHours = 23999976
     Dim selectedElementArray 
@@ -59,16 +59,16 @@ Sub purgeHoldArray(targetDate, dateThreshold)
           ' The dateThreshold is in days and ageInHours is in hours, so a threshold of 2 means 48
           ' hours. The age test also needs at least two IDs in field 0 and three in field 1.
           If UBound(Split(selectedElementArray(0),",")) >= 1 AND UBound(Split(selectedElementArray(1),",")) >= 2 AND ageInHours >= (dateThreshold * 24) Then 
-            myTempArray = myTempArray + vbcrlf + i
+            writeOutList = writeOutList + vbcrlf + i
           Else
               ' Done records are written out here only when old too; a younger one is kept below.
               If InStr(selectedElementArray(3),"done") > 0 AND ageInHours >= (dateThreshold * 24) Then
-                  myTempArray = myTempArray + vbcrlf + i
+                  writeOutList = writeOutList + vbcrlf + i
               End If
           End If
 
           If ageInHours < (dateThreshold * 24) Then
-              For Each k in Split(myTempArray,vbcrlf)
+              For Each k in Split(writeOutList,vbcrlf)
                  addElementToHoldArray(k)
                  clearRecords()
                  Dim tempArray

@@ -14,7 +14,7 @@ Public Partial Class DalroLor
     Private resultsFromRadiusConvert, resultLine, lastTime
 
     Sub startParse()
-        Dim currentLine, c, fso, inFile, stamp, errorLog
+        Dim currentLine, inStream, fso, inFile, stamp, errorLog
         Dim purgeEveryXnumberOfRecords As Object = 2000
         Dim writeEveryXnumberOfRecords As Object = 50
         Dim lineCount
@@ -37,11 +37,11 @@ Public Partial Class DalroLor
         If fso.FileExists(inputFile) = True Then
             inFile = fso.GetFile(inputFile)
             stamp = vbCrLf & "================" & Now() & "==================" & vbCrLf
-            c = inFile.OpenAsTextStream(1, -2)
+            inStream = inFile.OpenAsTextStream(1, -2)
             appendTofile(errorLog, Now())
             ' The loop keeps going after end of file while the queue still holds lines, because
             ' one accounting line can expand into several syslog lines.
-            Do While Not c.AtEndOfStream Or callQueue.Count > 0  'read a line from the stream
+            Do While Not inStream.AtEndOfStream Or callQueue.Count > 0  'read a line from the stream
                 '####purge old records every XXX records
                 If lineCount Mod purgeEveryXnumberOfRecords = 0 Then
                     appendTofile("cmelog.txt", vbCrLf & "PURGE: " & Now() & "    Record# " & lineCount & "   HoldArray Before Purge: " & UBound(holdFileArray) & "  LastTime:" & lastTime)
@@ -57,7 +57,7 @@ Public Partial Class DalroLor
                 If callQueue.Count > 0 Then ' read the line, if the queue is not empty
                     currentLine = callQueue.Dequeue()
                 Else
-                    currentLine = c.ReadLine ' read the line, if the queue is empty
+                    currentLine = inStream.ReadLine ' read the line, if the queue is empty
 
 
                     ' A line with more than 114 fields is treated as an accounting line. It is
@@ -154,7 +154,7 @@ Public Partial Class DalroLor
             Me.writeHoldFile(holdFile)
 
             '*********************** file handling *************
-            c.Close()
+            inStream.Close()
 
             ' The stamp was built before reading, so it marks the run's start and precedes the
             ' input in the backup.
